@@ -15,8 +15,7 @@ Public Class ReplyTests
 
     <Fact>
     Public Sub ReadFileWithoutPartnerNummerFails()
-        Dim file As String = Path.GetTempFileName()
-        IO.File.WriteAllText(file, IO.File.ReadAllText(Example("partnerNat.xml")).Replace("<partnerNummer>100001</partnerNummer>", ""))
+        Dim file As String = Changed("partnerNat.xml", "<partnerNummer>100001</partnerNummer>", "")
         TakeLog()
         Assert.False(XMLHandling.Load(New FileInfo(file)))
         Assert.Contains("Fehler in PartnerNat, keine Partnernummer", TakeLog())
