@@ -570,8 +570,8 @@ Module DBHandling
                 rowo("SAWBG00") = ""
                 rowo("NRBEE00") = 0
                 rowo("SAINT00") = ""
-                rowo("BKPARSQ") = "" & _rs._ResultContent._partnerNat._kurzname ' <- unicode notation
-                rowo("CDPARSQ") = "" & UCase(_rs._ResultContent._partnerNat._kurzname) ' UCase damit INTRANET-Anfrage nach ID funktioniert
+                rowo("BKPARSQ") = "" & _rs._ResultContent._partnerJur._kurzname ' <- unicode notation
+                rowo("CDPARSQ") = "" & UCase(_rs._ResultContent._partnerJur._kurzname) ' UCase damit INTRANET-Anfrage nach ID funktioniert
                 '== WICHTIG ===
                 rowo("CDMUTER") = Globals.CDMUTER
                 rowo("TSMUT00") = CStr(Now)
@@ -588,14 +588,14 @@ Module DBHandling
                 If _rs._ResultContent._partnerJur.__NRNAT01 <> "" Then daten_EtPar0.Tables(0).Rows(0).Item("NRNAT01") = _rs._ResultContent._partnerJur.__NRNAT01
                 If _rs._ResultContent._partnerJur._partnerAbwicklungsformCode <> "" Then daten_EtPar0.Tables(0).Rows(0).Item("CDPAW00") = _rs._ResultContent._partnerJur._partnerAbwicklungsformCode
                 If _rs._ResultContent._partnerJur._sprache <> "" Then daten_EtPar0.Tables(0).Rows(0).Item("NRSPA00") = _rs._ResultContent._partnerJur._sprache
-                If _rs._ResultContent._partnerJur.__SAREC00 <> "" Then daten_EtPar0.Tables(0).Rows(0).Item("SAREC00") = _rs._ResultContent._partnerNat.__SAREC00
+                If _rs._ResultContent._partnerJur.__SAREC00 <> "" Then daten_EtPar0.Tables(0).Rows(0).Item("SAREC00") = _rs._ResultContent._partnerJur.__SAREC00
                 updateText = " update"
             End If
             Dim onrb As New System.Data.SqlClient.SqlCommandBuilder(onr_EtPar0)
             onr_EtPar0.Update(daten_EtPar0, "edoka_EtPar0")
             onr_EtPar0.Dispose()
             daten_EtPar0.Clear()
-            Form1.Log("PartnerJur EtPar0: " & _rs._ResultContent._partnerNat._partnerNummer & updateText & " erfolgreich")
+            Form1.Log("PartnerJur EtPar0: " & _rs._ResultContent._partnerJur._partnerNummer & updateText & " erfolgreich")
         Catch ex As Exception
             Form1.Log("DBHandling.partnerJur, Tabelle EtPar0: " & ex.Message)
             partnerJurOk = False
@@ -631,7 +631,7 @@ Module DBHandling
             onr_HAUPTADRESSE.Update(daten_HAUPTADRESSE, "partner_Hauptadresse")
             onr_HAUPTADRESSE.Dispose()
             daten_HAUPTADRESSE.Clear()
-            Form1.Log("PartnerJur partner_Hauptadresse: " & _rs._ResultContent._partnerNat._partnerNummer & updateText & " erfolgreich")
+            Form1.Log("PartnerJur partner_Hauptadresse: " & _rs._ResultContent._partnerJur._partnerNummer & updateText & " erfolgreich")
         Catch ex As Exception
             Form1.Log("DBHandling.partnerJur, Tabelle partner_Hauptadresse: " & ex.Message)
             partnerJurOk = False

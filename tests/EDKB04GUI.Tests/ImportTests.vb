@@ -31,15 +31,23 @@ Public Class ImportTests
     End Sub
 
     <Fact>
-    Public Sub LegalPersonIsInserted()
+    Public Sub LegalPersonIsInsertedThenUpdatedWithItsOwnFields()
         Dim log As String = Import(Example("partnerJur.xml"))
-        Assert.Contains("PartnerJur Etparu: 200002 insert erfolgreich", log)
+        For Each table As String In {"partner", "Etparu", "EtPar0", "partner_Hauptadresse"}
+            Assert.Contains("PartnerJur " & table & ": 200002 insert erfolgreich", log)
+        Next
         Assert.Contains("DB Abgleich ENDE", log)
         Dim etparu As DataRow = Query("select * from Etparu where nrpar00 = 200002").Rows(0)
         Assert.Equal({1995, 2}, {etparu("DMGRDJJ"), etparu("SAREC00")})
         Assert.Equal("Muster Holding AG", Query("select * from partner_Hauptadresse where nrpar00 = 200002").Rows(0)("BENNMZ1"))
         Assert.Equal(1, Query("select * from partner where nrpar00 = 200002").Rows.Count)
-        Assert.Equal(1, Query("select * from edoka_EtPar0 where nrpar00 = 200002").Rows.Count)
+        Dim etpar0 As DataRow = Query("select * from edoka_EtPar0 where nrpar00 = 200002").Rows(0)
+        Assert.Equal({"Muster Holding", "MUSTER HOLDING"}, {etpar0("BKPARSQ"), etpar0("CDPARSQ")})
+
+        log = Import(Changed("partnerJur.xml", "<status>1</status>" & vbLf & "      <partnerNummer>", "<status>9</status>" & vbLf & "      <partnerNummer>"))
+        Assert.Contains("PartnerJur EtPar0: 200002 update erfolgreich", log)
+        Assert.Contains("DB Abgleich ENDE", log)
+        Assert.Equal(7, Query("select * from edoka_EtPar0 where nrpar00 = 200002").Rows(0)("SAREC00"))
     End Sub
 
     <Fact>
