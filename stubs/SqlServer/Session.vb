@@ -38,7 +38,7 @@ Public Class Session
                     Send(reply.ToArray())
                 Loop
             End Using
-        Catch ex As Exception When TypeOf ex Is IOException OrElse TypeOf ex Is EndOfStreamException
+        Catch ex As IOException
         End Try
     End Sub
 
