@@ -286,8 +286,7 @@ Public Class Session
         Dim names As New MemoryStream()
         For Each table As String In tables
             names.WriteByte(1)
-            names.Write(BitConverter.GetBytes(CShort(table.Length)))
-            names.Write(Encoding.Unicode.GetBytes(table))
+            names.Write(Tokens.UsVarchar(table))
         Next
         reply.Token(&HA4, names.ToArray())
         reply.Token(&HA5, info.ToArray())

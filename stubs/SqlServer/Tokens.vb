@@ -8,6 +8,10 @@ Public Class Tokens
         Return New Byte() {CByte(text.Length)}.Concat(Encoding.Unicode.GetBytes(text)).ToArray()
     End Function
 
+    Public Shared Function UsVarchar(ByVal text As String) As Byte()
+        Return BitConverter.GetBytes(CUShort(text.Length)).Concat(Encoding.Unicode.GetBytes(text)).ToArray()
+    End Function
+
     Public Shared Function BVarbyte(ByVal bytes As Byte()) As Byte()
         Return New Byte() {CByte(bytes.Length)}.Concat(bytes).ToArray()
     End Function
@@ -36,8 +40,7 @@ Public Class Tokens
         Dim body As New MemoryStream()
         body.Write(BitConverter.GetBytes(50000))
         body.Write({1, 16})
-        body.Write(BitConverter.GetBytes(CUShort(message.Length)))
-        body.Write(Encoding.Unicode.GetBytes(message))
+        body.Write(UsVarchar(message))
         body.Write(BVarchar("SqlServer stand-in"))
         body.WriteByte(0)
         body.Write(BitConverter.GetBytes(1))
