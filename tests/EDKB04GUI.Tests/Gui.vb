@@ -1,5 +1,3 @@
-Imports EDKB04GUI
-
 <Assembly: CollectionBehavior(DisableTestParallelization:=True)>
 
 ''' <summary>

@@ -1,5 +1,3 @@
-Imports System.IO
-
 Public Class QueueTests
     Private Function NewQueue() As String
         Dim root As String = Path.Combine(Path.GetTempPath(), Path.GetRandomFileName())

@@ -1,6 +1,3 @@
-Imports System.IO
-Imports EDKB04GUI
-
 Public Class ReplyTests
     <Fact>
     Public Sub ReadFileFillsStammdatenAndValidates()
