@@ -653,7 +653,6 @@ End Function
                         _ResultContent._partnerNat._kurzname = _ResultContent._partnerNat._vorname + " " + _ResultContent._partnerNat._name
                     End If
                     _ResultContent._partnerNat._ablaufDatum = TransformDate(_ResultContent._partnerNat._ablaufDatum, "")
-                    _ResultContent._partnerNat._nationalitaet = TransformLand(_ResultContent._partnerNat._nationalitaet)
                     _ResultContent._partnerNat.__CDVIG00 = Transform_generic("cardone2CDVIG00", _ResultContent._partnerNat._versandInstruktion)
                     _ResultContent._partnerNat.__SAVRS00 = Transform_generic("cardone2SAVRS00", _ResultContent._partnerNat._versandInstruktion)
                     ' These fields get fixed values whatever the reply contained.

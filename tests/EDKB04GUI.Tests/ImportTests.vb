@@ -1,7 +1,7 @@
 Public Class ImportTests
     <Fact>
     Public Sub NaturalPersonIsInsertedThenUpdatedInPlace()
-        Dim log As String = Import(Example("partnerNat.xml"))
+        Dim log As String = Import(Changed("partnerNat.xml", "<nationalitaet>CH</nationalitaet>", "<nationalitaet>DE</nationalitaet>"))
         For Each table As String In {"partner", "etparn", "EtPar0", "partner_Hauptadresse", "edoka_etbez0"}
             Assert.Contains("PartnerNat " & table & ": 100001 insert erfolgreich", log)
         Next
@@ -16,7 +16,7 @@ Public Class ImportTests
         Assert.Equal(New DateTime(1970, 3, 15), etparn("DMGEB00"))
         Dim etpar0 As DataRow = Query("select * from edoka_EtPar0 where nrpar00 = 100001").Rows(0)
         Assert.Equal({"Hans Muster", "HANS MUSTER"}, {etpar0("BKPARSQ"), etpar0("CDPARSQ")})
-        Assert.Equal(756, etpar0("NRDOM00"))
+        Assert.Equal({756, 276}, {etpar0("NRDOM00"), etpar0("NRNAT01")})
         Dim address As DataRow = Query("select * from partner_Hauptadresse where nrpar00 = 100001").Rows(0)
         Assert.Equal({1, 756, 2}, {address("NRTTV00"), address("NRLND00"), address("SAREC00")})
 
