@@ -176,8 +176,6 @@ INSERT INTO av_Partner_Mapping (Element, Wert1, Wert2) VALUES ('cardone2saldiert
 INSERT INTO av_Partner_Mapping (Element, Wert1, Wert2) VALUES ('cardone2saldiert', '9', 'True');
 INSERT INTO av_Partner_Mapping (Element, Wert1, Wert2) VALUES ('cardone2SAREC00', '1', '2');
 INSERT INTO av_Partner_Mapping (Element, Wert1, Wert2) VALUES ('cardone2SAREC00', '9', '7');
-INSERT INTO av_Partner_Mapping (Element, Wert1, Wert2) VALUES ('cardone2SAREC00', 'False', '2');
-INSERT INTO av_Partner_Mapping (Element, Wert1, Wert2) VALUES ('cardone2SAREC00', 'True', '7');
 INSERT INTO av_Partner_Mapping (Element, Wert1, Wert2) VALUES ('cardone2CDVIG00', '1', '1');
 INSERT INTO av_Partner_Mapping (Element, Wert1, Wert2) VALUES ('cardone2CDVIG00', '2', '2');
 INSERT INTO av_Partner_Mapping (Element, Wert1, Wert2) VALUES ('cardone2SAVRS00', '1', '0');

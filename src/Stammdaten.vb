@@ -354,16 +354,16 @@ Public Class Stammdaten
             b = ExistsNode(ROOTNODE + "/resultContent/mitarbeiter")
             If b = True Then
                 HasMitarbeiter = True
-                _ResultContent._mitarbeiter._ablaufDatumMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/Mitarbeiter/ablaufDatumMitarbeiter")
-                _ResultContent._mitarbeiter._emailMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/Mitarbeiter/emailMitarbeiter")
-                _ResultContent._mitarbeiter._faxMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/Mitarbeiter/faxMitarbeiter")
-                _ResultContent._mitarbeiter._idMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/Mitarbeiter/idMitarbeiter")
-                _ResultContent._mitarbeiter._nameMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/Mitarbeiter/nameMitarbeiter")
-                _ResultContent._mitarbeiter._partnerNummerBankEinheit = ReadSingleNode(ROOTNODE + "/resultContent/Mitarbeiter/partnerNummerBankEinheit")
-                _ResultContent._mitarbeiter._partnerNummerMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/Mitarbeiter/partnerNummerMitarbeiter")
-                _ResultContent._mitarbeiter._status = ReadSingleNode(ROOTNODE + "/resultContent/Mitarbeiter/status")
-                _ResultContent._mitarbeiter._telMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/Mitarbeiter/telMitarbeiter")
-                _ResultContent._mitarbeiter._vornameMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/Mitarbeiter/vornameMitarbeiter")
+                _ResultContent._mitarbeiter._ablaufDatumMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/ablaufDatumMitarbeiter")
+                _ResultContent._mitarbeiter._emailMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/emailMitarbeiter")
+                _ResultContent._mitarbeiter._faxMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/faxMitarbeiter")
+                _ResultContent._mitarbeiter._idMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/idMitarbeiter")
+                _ResultContent._mitarbeiter._nameMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/nameMitarbeiter")
+                _ResultContent._mitarbeiter._partnerNummerBankEinheit = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/partnerNummerBankEinheit")
+                _ResultContent._mitarbeiter._partnerNummerMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/partnerNummerMitarbeiter")
+                _ResultContent._mitarbeiter._status = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/status")
+                _ResultContent._mitarbeiter._telMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/telMitarbeiter")
+                _ResultContent._mitarbeiter._vornameMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/vornameMitarbeiter")
             End If
 
             b = ExistsNode(ROOTNODE + "/resultContent/vv")
@@ -658,11 +658,10 @@ End Function
                     ' These fields get fixed values whatever the reply contained.
                     _ResultContent._partnerNat._auslaenderstatus = "0"
                     _ResultContent._partnerNat._sex = Transform_sex(_ResultContent._partnerNat._sex)
-                    _ResultContent._partnerNat._status = Transform_generic("cardone2saldiert", _ResultContent._partnerNat._status)
-                    ' __SAREC00 is looked up from _status after the line above has already
-                    ' replaced it with its mapped value, so swapping these two lines changes which
-                    ' code is looked up.
+                    ' __SAREC00 is looked up from the reply's status code, before the line below
+                    ' replaces _status with its mapped value.
                     _ResultContent._partnerNat.__SAREC00 = Transform_generic("cardone2SAREC00", _ResultContent._partnerNat._status)
+                    _ResultContent._partnerNat._status = Transform_generic("cardone2saldiert", _ResultContent._partnerNat._status)
                     _ResultContent._partnerNat.__DMGEBJJ = TransformDatetoYear(_ResultContent._partnerNat._geburtsDatum)
                     ' This writes to __DMGEB00 and leaves _geburtsDatum raw, so the year line
                     ' above still sees the source format.

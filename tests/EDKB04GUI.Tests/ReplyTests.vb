@@ -11,6 +11,14 @@ Public Class ReplyTests
     End Sub
 
     <Fact>
+    Public Sub ReadFileFillsMitarbeiter()
+        Dim file As String = Changed("partnerNat.xml", "</resultContent>", "<mitarbeiter><idMitarbeiter>4712</idMitarbeiter></mitarbeiter></resultContent>")
+        Assert.True(XMLHandling.Load(New FileInfo(file)))
+        Assert.True(XMLHandling.Stamm1.HasMitarbeiter)
+        Assert.Equal("4712", XMLHandling.Stamm1._ResultContent._mitarbeiter._idMitarbeiter)
+    End Sub
+
+    <Fact>
     Public Sub ReadFileWithoutPartnerNummerFails()
         Dim file As String = Changed("partnerNat.xml", "<partnerNummer>100001</partnerNummer>", "")
         TakeLog()
