@@ -55,10 +55,9 @@ Module DBHandling
                 If _rs._ResultContent._partnerNat._ablaufDatum <> "" Then rowo("validto") = _rs._ResultContent._partnerNat._ablaufDatum
                 rowo("SAVRS00") = _rs._ResultContent._partnerNat.__SAVRS00
                 rowo("CDVIG00") = _rs._ResultContent._partnerNat.__CDVIG00
-                ' CBool on a string accepts "True", "False" or a number. An empty or other text
-                ' throws here, so, unlike the update branch, the whole partner insert fails when
-                ' _status is empty and only the Catch logs it.
-                rowo("saldiert") = CBool(_rs._ResultContent._partnerNat._status)
+                ' CBool on a string accepts "True", "False" or a number. As in the update branch,
+                ' an empty _status leaves saldiert unset.
+                If _rs._ResultContent._partnerNat._status <> "" Then rowo("saldiert") = CBool(_rs._ResultContent._partnerNat._status)
                 ' Funktion zur Beschaffung der CDVSA00 aus der AMS_versandart
                 rowo("cdvsa00") = hlp_Versandart(_rs._ResultContent._partnerNat._partnerNummer)
 
@@ -109,7 +108,7 @@ Module DBHandling
                 ' column then stays unset on insert and keeps its stored value on update.
                 If _rs._ResultContent._partnerNat.__DMGEB00 <> "" And _rs._ResultContent._partnerNat.__DMGEB00 <> "00.00.0000" Then rowo("DMGEB00") = _rs._ResultContent._partnerNat.__DMGEB00
                 rowo("NRSEX00") = _rs._ResultContent._partnerNat._sex
-                rowo("SAREC00") = _rs._ResultContent._partnerNat.__SAREC00
+                If _rs._ResultContent._partnerNat.__SAREC00 <> "" Then rowo("SAREC00") = _rs._ResultContent._partnerNat.__SAREC00
                 '-- OPTIONAL
                 rowo("NRABE00") = 0
                 rowo("NRVRN00") = 9999
@@ -173,7 +172,7 @@ Module DBHandling
                 rowo("NRNAT01") = _rs._ResultContent._partnerNat.__NRNAT01
                 rowo("CDPAW00") = _rs._ResultContent._partnerNat._partnerAbwicklungsformCode
                 rowo("NRSPA00") = _rs._ResultContent._partnerNat._sprache
-                rowo("SAREC00") = _rs._ResultContent._partnerNat.__SAREC00
+                If _rs._ResultContent._partnerNat.__SAREC00 <> "" Then rowo("SAREC00") = _rs._ResultContent._partnerNat.__SAREC00
                 '-- OPTIONAL
                 rowo("BKPAR00") = ""
                 rowo("NRVRN00") = 9999
@@ -284,7 +283,7 @@ Module DBHandling
                 rowo("CDMUTER") = Globals.CDMUTER
                 rowo("TSMUT00") = CStr(Now)
                 rowo("DMERF00") = CStr(Now)
-                rowo("SAREC00") = _rs._ResultContent._partnerNat.__SAREC00
+                If _rs._ResultContent._partnerNat.__SAREC00 <> "" Then rowo("SAREC00") = _rs._ResultContent._partnerNat.__SAREC00
 
                 daten_edoka_etbez0.Tables.Item(0).Rows.Add(rowo)
                 updateText = " insert"
@@ -334,9 +333,9 @@ Module DBHandling
             End Try
         Else
             ' Wenn Feld NRMAN12 leer, dann lösche vorhandene etmia am Partner 
+            Dim SqlConnect = New System.Data.SqlClient.SqlConnection
             Try
                 Dim SqlComm As New System.Data.SqlClient.SqlCommand
-                Dim SqlConnect = New System.Data.SqlClient.SqlConnection
                 SqlComm.CommandText = "DELETE FROM etmia0 WHERE nrpar00 = @nrpar00"
                 SqlComm.Parameters.AddWithValue("@nrpar00", _rs._ResultContent._partnerNat._partnerNummer)
                 SqlComm.CommandTimeout = SqlTimeOut
@@ -349,6 +348,7 @@ Module DBHandling
                 SqlConnect.Dispose()
                 updateText = " delete"
             Catch ex As Exception
+                SqlConnect.Dispose()
                 Form1.Log("DBHandling.partnerNat, Tabelle etmia0: " & ex.Message)
                 partnerNatOk = False
             End Try
@@ -394,9 +394,9 @@ Module DBHandling
                 partnerNatOk = False
             End Try
         Else
+            Dim SqlConnect = New System.Data.SqlClient.SqlConnection
             Try
                 Dim SqlComm As New System.Data.SqlClient.SqlCommand
-                Dim SqlConnect = New System.Data.SqlClient.SqlConnection
                 ' No row is deleted here, unlike etmia0 above. All rows of the partner get SAREC00
                 ' = 7.
                 SqlComm.CommandText = "UPDATE edoka_etvip0_data SET SAREC00 = 7 WHERE nrpar00 = @nrpar00"
@@ -411,6 +411,7 @@ Module DBHandling
                 SqlConnect.Dispose()
                 updateText = " inaktiv SAREC00=7"
             Catch ex As Exception
+                SqlConnect.Dispose()
                 Form1.Log("DBHandling.partnerNat, Tabelle edoka_etvip0_data: " & ex.Message)
                 partnerNatOk = False
             End Try
@@ -456,7 +457,7 @@ Module DBHandling
                 If _rs._ResultContent._partnerJur._ablaufDatum <> "" Then rowo("validto") = _rs._ResultContent._partnerJur._ablaufDatum
                 ' CBool on a string accepts "True", "False" or a number. An empty or other text
                 ' throws here, so the whole partner insert fails when _status is empty.
-                rowo("saldiert") = CBool(_rs._ResultContent._partnerJur._status)
+                If _rs._ResultContent._partnerJur._status <> "" Then rowo("saldiert") = CBool(_rs._ResultContent._partnerJur._status)
                 rowo("SAVRS00") = _rs._ResultContent._partnerJur.__SAVRS00
                 rowo("CDVIG00") = _rs._ResultContent._partnerJur.__CDVIG00
                 rowo("cdvsa00") = hlp_Versandart(_rs._ResultContent._partnerJur._partnerNummer)
@@ -500,7 +501,7 @@ Module DBHandling
                 ' well as on update.
                 If _rs._ResultContent._partnerJur.__DMGRD00 <> "" Then rowo("DMGRD00") = _rs._ResultContent._partnerJur.__DMGRD00
                 If _rs._ResultContent._partnerJur.__DMGRDJJ <> "" Then rowo("DMGRDJJ") = _rs._ResultContent._partnerJur.__DMGRDJJ
-                rowo("SAREC00") = _rs._ResultContent._partnerJur.__SAREC00
+                If _rs._ResultContent._partnerJur.__SAREC00 <> "" Then rowo("SAREC00") = _rs._ResultContent._partnerJur.__SAREC00
                 '** OPTIONAL *****************************************
                 rowo("NRVRN00") = "9999"
                 rowo("DMAFLJJ") = "0"
@@ -552,7 +553,7 @@ Module DBHandling
                 rowo("NRNAT01") = _rs._ResultContent._partnerJur.__NRNAT01
                 rowo("CDPAW00") = _rs._ResultContent._partnerJur._partnerAbwicklungsformCode
                 rowo("NRSPA00") = _rs._ResultContent._partnerJur._sprache
-                rowo("SAREC00") = _rs._ResultContent._partnerJur.__SAREC00
+                If _rs._ResultContent._partnerJur.__SAREC00 <> "" Then rowo("SAREC00") = _rs._ResultContent._partnerJur.__SAREC00
                 '-- OPTIONAL
                 rowo("BKPAR00") = ""
                 rowo("NRVRN00") = 9999

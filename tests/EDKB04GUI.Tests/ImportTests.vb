@@ -51,6 +51,22 @@ Public Class ImportTests
     End Sub
 
     <Fact>
+    Public Sub PartnerWithoutStatusIsStillInserted()
+        Dim status As String = "<status>1</status>" & vbLf & "      <partnerNummer>"
+        Dim noStatus As String = "<status></status>" & vbLf & "      <partnerNummer>"
+        Dim log As String = Import(Changed(Changed("partnerNat.xml", "100001", "100005"), status, noStatus))
+        For Each table As String In {"partner", "etparn", "EtPar0", "edoka_etbez0"}
+            Assert.Contains("PartnerNat " & table & ": 100005 insert erfolgreich", log)
+        Next
+        Assert.Contains("DB Abgleich ENDE", log)
+        log = Import(Changed(Changed("partnerJur.xml", "200002", "200005"), status, noStatus))
+        For Each table As String In {"partner", "Etparu", "EtPar0"}
+            Assert.Contains("PartnerJur " & table & ": 200005 insert erfolgreich", log)
+        Next
+        Assert.Contains("DB Abgleich ENDE", log)
+    End Sub
+
+    <Fact>
     Public Sub VvGetsTheNextKeyAndIsFoundAgainByExterneNr()
         Dim before As Integer = Query("select * from vv").Rows.Count
         Dim log As String = Import(Example("vv.xml"))
