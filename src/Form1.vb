@@ -13,9 +13,8 @@ Public Class Form1
         
         OpenFileDialog1.Title = "Bitte XML File angeben"
         OpenFileDialog1.Filter = "XML Daten|*.xml"
-        ' The dialog result is not checked. On cancel, FileName keeps its last value, initially
-        ' "OpenFileDialog1".
-        OpenFileDialog1.ShowDialog()
+        ' On cancel, nothing is loaded and the buttons stay as they are.
+        If OpenFileDialog1.ShowDialog() <> DialogResult.OK Then Exit Sub
         Try
             Log("Lese Datei:" & OpenFileDialog1.FileName)
             FLoadedXML = XMLHandling.Load(New FileInfo(OpenFileDialog1.FileName))
@@ -140,6 +139,8 @@ Public Class Form1
             Log("Error: " + e.Message)
             Log("Errorcode: " + CStr(e.CompletionCode))
             Log("Reasoncode: " + CStr(e.ReasonCode))
+        Catch e As Exception
+            Log("MQ Error: " + e.Message)
         End Try
 
         Try
@@ -175,7 +176,7 @@ Public Class Form1
                         Log("no more messages")
                         fMoreMessages = False
                     Else
-                        Log("MQQueue::Get ended with {0}: " + e.Message)
+                        Log(String.Format("MQQueue::Get ended with {0}: ", e.Reason) + e.Message)
                         If (e.Reason = MQC.MQRC_CONNECTION_BROKEN) Then
                             fMoreMessages = False
                         End If

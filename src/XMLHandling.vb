@@ -72,6 +72,7 @@ Module XMLHandling
 
         Catch ex As Exception
             Form1.Log("Error Load: " & ex.Message)
+            bError = False
         End Try
 
         Return bError
@@ -106,6 +107,7 @@ Module XMLHandling
 
         Catch ex As Exception
             Form1.Log("Error Import: " & ex.Message)
+            bError = False
         End Try
 
         Return bError
@@ -114,8 +116,9 @@ Module XMLHandling
 #Region "Validation"
 
     Private Function IsValid(ByVal xmlImportFile As System.IO.FileInfo) As Boolean
+        Dim nodeReader As XmlTextReader = Nothing
         Try
-            Dim nodeReader As New XmlTextReader(xmlImportFile.FullName)
+            nodeReader = New XmlTextReader(xmlImportFile.FullName)
             nodeReader.XmlResolver = Nothing
             Dim reader As New XmlValidatingReader(nodeReader)
             reader.XmlResolver = Nothing
@@ -139,6 +142,7 @@ Module XMLHandling
 
         Catch ex As Exception
             ' A malformed or unreadable file counts as invalid instead of throwing to the caller.
+            If nodeReader IsNot Nothing Then nodeReader.Close()
             _validationSuccess = False
             Return _validationSuccess
         End Try

@@ -32,4 +32,26 @@ Public Class QueueTests
         Assert.Contains("no more messages", TakeLog())
         Assert.False(Form.btImport.Enabled)
     End Sub
+
+    <Fact>
+    Public Sub MalformedMessageIsNotImported()
+        File.WriteAllText(Path.Combine(NewQueue(), "0001.msg"), "<result><resultHeader>")
+        Form.btConnect.PerformClick()
+        Form.btImport.PerformClick()
+        Assert.Contains("Error Import", TakeLog())
+        Assert.False(Form.btDBImport.Enabled)
+    End Sub
+
+    <Fact>
+    Public Sub NonNumericPortIsLogged()
+        NewQueue()
+        Try
+            Form.tbPort.Text = "abc"
+            Form.btConnect.PerformClick()
+        Finally
+            Form.tbPort.Text = "1416"
+        End Try
+        Assert.Contains("MQ Error:", TakeLog())
+        Assert.False(Form.btImport.Enabled)
+    End Sub
 End Class
