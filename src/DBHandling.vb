@@ -455,8 +455,8 @@ Module DBHandling
                 '-- PFLICHT
                 rowo("nrpar00") = _rs._ResultContent._partnerJur._partnerNummer
                 If _rs._ResultContent._partnerJur._ablaufDatum <> "" Then rowo("validto") = _rs._ResultContent._partnerJur._ablaufDatum
-                ' CBool on a string accepts "True", "False" or a number. An empty or other text
-                ' throws here, so the whole partner insert fails when _status is empty.
+                ' CBool on a string accepts "True", "False" or a number; other text throws here.
+                ' As in the update branch, an empty _status leaves saldiert unset.
                 If _rs._ResultContent._partnerJur._status <> "" Then rowo("saldiert") = CBool(_rs._ResultContent._partnerJur._status)
                 rowo("SAVRS00") = _rs._ResultContent._partnerJur.__SAVRS00
                 rowo("CDVIG00") = _rs._ResultContent._partnerJur.__CDVIG00
