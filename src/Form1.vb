@@ -108,7 +108,6 @@ Public Class Form1
     Private Function ReadfromMQ() As Boolean
         Dim QueueManager As MQQueueManager
         Dim destinationQueue As MQQueue
-        Dim strInMessage As String
 
         ' If opening the queue fails, this stays Nothing and the Get below throws; that error is
         ' logged as a GET error.
@@ -130,7 +129,7 @@ Public Class Form1
                 ' Accessing the queue.
 
                 destinationQueue = QueueManager.AccessQueue(sQueueName, _
-                CInt(CInt(MQC.MQOO_INPUT_AS_Q_DEF) Or CInt(MQC.MQOO_FAIL_IF_QUIESCING)))
+                MQC.MQOO_INPUT_AS_Q_DEF Or MQC.MQOO_FAIL_IF_QUIESCING)
 
             Catch e As Exception
                 Log("MQ Error: " + e.Message)
@@ -161,9 +160,8 @@ Public Class Form1
                     ' Only string-format messages are taken as XML. Otherwise strXMLContent keeps
                     ' its earlier content.
                     If destinationMessage.Format.CompareTo(MQC.MQFMT_STRING) = 0 Then
-                        strInMessage = destinationMessage.ReadString(destinationMessage.MessageLength)
-                        strXMLContent = strInMessage
-                        Log("Message Length:" & Len(strInMessage) & " Chars")
+                        strXMLContent = destinationMessage.ReadString(destinationMessage.MessageLength)
+                        Log("Message Length:" & Len(strXMLContent) & " Chars")
                         ReadfromMQ = True
                     Else
                         Log("Non-text message")
