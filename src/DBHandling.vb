@@ -778,7 +778,7 @@ Module DBHandling
                 ' empty or non-boolean value makes the whole partner step fail.
                 rowo("CDVSA00") = CBool(_rs._ResultContent._hauptAdresse._versandfaehig)
                 '** saldiert als True vorbelegen
-                rowo("saldiert") = CBool("True")
+                rowo("saldiert") = True
 
                 daten_partner.Tables.Item(0).Rows.Add(rowo)
                 updateText = " insert"
@@ -853,8 +853,8 @@ Module DBHandling
     End Function
 
     Public Function Mitarbeiter() As Boolean
-        Dim BenutzerOk As Boolean = False
-        Return BenutzerOk
+        Dim MitarbeiterOk As Boolean = False
+        Return MitarbeiterOk
     End Function
 
     Public Function VV() As Boolean
@@ -948,19 +948,19 @@ Module DBHandling
         '09                           CH (alle) mit Option für Regierungsbank 
 
         '1st level support
-        Dim sqlOleDataAdapter As New SqlClient.SqlDataAdapter("Select * from  ams_versandart where nrpar00=" & nrpar00, sConnectionString_edoka)
-        Dim dataSet_checkId As New DataSet
+        Dim sqlAdapter As New SqlClient.SqlDataAdapter("Select * from  ams_versandart where nrpar00=" & nrpar00, sConnectionString_edoka)
+        Dim dataSet_versandart As New DataSet
         Dim versandart As Integer = 0
 
         Try
-            sqlOleDataAdapter.Fill(dataSet_checkId, "ex")
+            sqlAdapter.Fill(dataSet_versandart, "ex")
             Dim n As Integer
-            For n = 0 To dataSet_checkId.Tables(0).Rows.Count - 1
+            For n = 0 To dataSet_versandart.Tables(0).Rows.Count - 1
                 ' One row with a non-NULL cdvsa00 outside "00", "01" and "02" is enough to make
                 ' the result 1. No rows, only NULLs, or only those three codes give 0. Example:
                 ' rows "01" and "15" give 1.
-                If dataSet_checkId.Tables(0).Rows(n).Item("cdvsa00") IsNot System.DBNull.Value Then
-                    If dataSet_checkId.Tables(0).Rows(n).Item("cdvsa00") <> "00" And dataSet_checkId.Tables(0).Rows(n).Item("cdvsa00") <> "01" And dataSet_checkId.Tables(0).Rows(n).Item("cdvsa00") <> "02" Then
+                If dataSet_versandart.Tables(0).Rows(n).Item("cdvsa00") IsNot System.DBNull.Value Then
+                    If dataSet_versandart.Tables(0).Rows(n).Item("cdvsa00") <> "00" And dataSet_versandart.Tables(0).Rows(n).Item("cdvsa00") <> "01" And dataSet_versandart.Tables(0).Rows(n).Item("cdvsa00") <> "02" Then
                         versandart = 1
                     End If
                 End If
@@ -971,8 +971,8 @@ Module DBHandling
             ' result as when no row qualifies.
             Form1.Log("Warnung: Versandart " & ex.Message & " - Partner: " & nrpar00)
         Finally
-            dataSet_checkId.Dispose()
-            sqlOleDataAdapter.Dispose()
+            dataSet_versandart.Dispose()
+            sqlAdapter.Dispose()
         End Try
     End Function
 
@@ -981,27 +981,27 @@ Module DBHandling
     ''' </summary>
     Private Function hlp_Exemplare(ByVal nrpar00 As Integer) As Integer
         '1st level support
-        Dim sqlOleDataAdapter As New SqlClient.SqlDataAdapter("Select * from  ams_exemplare where nrpar00=" & nrpar00, sConnectionString_edoka)
-        Dim dataSet_checkId As New DataSet
+        Dim sqlAdapter As New SqlClient.SqlDataAdapter("Select * from  ams_exemplare where nrpar00=" & nrpar00, sConnectionString_edoka)
+        Dim dataSet_exemplare As New DataSet
         Dim anzahlExemplare As Integer
         Try
-            sqlOleDataAdapter.Fill(dataSet_checkId, "ex")
+            sqlAdapter.Fill(dataSet_exemplare, "ex")
             ' No row, or a NULL azepl00, counts as 1 copy; otherwise the stored count is returned
             ' as is, e.g. 3 stays 3.
-            If dataSet_checkId.Tables(0).Rows.Count = 0 Then
+            If dataSet_exemplare.Tables(0).Rows.Count = 0 Then
                 anzahlExemplare = 1
-            ElseIf dataSet_checkId.Tables(0).Rows(0).Item("azepl00") Is System.DBNull.Value Then
+            ElseIf dataSet_exemplare.Tables(0).Rows(0).Item("azepl00") Is System.DBNull.Value Then
                 anzahlExemplare = 1
             Else
-                anzahlExemplare = dataSet_checkId.Tables(0).Rows(0).Item("azepl00")
+                anzahlExemplare = dataSet_exemplare.Tables(0).Rows(0).Item("azepl00")
             End If
             Return anzahlExemplare
         Catch ex As Exception
             ' The Catch has no Return, so an error yields 0, not the default of 1 used above.
             Form1.Log("Fehler Exemplare " & ex.Message & " - Partner: " & nrpar00)
         Finally
-            dataSet_checkId.Dispose()
-            sqlOleDataAdapter.Dispose()
+            dataSet_exemplare.Dispose()
+            sqlAdapter.Dispose()
         End Try
     End Function
 
