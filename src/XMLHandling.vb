@@ -8,24 +8,23 @@ Module XMLHandling
 
     ''' <summary>
     ''' Returns True only if the file is valid, fills Stamm1 and has a result header; for
-    ''' PartnerNat, a partner number and an adviser ID are also required. bError carries this
-    ''' result, so True means success.
+    ''' PartnerNat, a partner number and an adviser ID are also required.
     ''' </summary>
     Public Function Load(ByVal xmlImportFile As System.IO.FileInfo) As Boolean
 
-        Dim bError As Boolean = True
+        Dim bSuccess As Boolean = True
         Dim xmlDocument As XmlDocument
 
         Try
 
             If Not IsValid(xmlImportFile) Then
                 Form1.Log("XML File NOT Valid")
-                bError = False
+                bSuccess = False
             Else
                 Form1.Log("XML File Valid")
             End If
 
-            If bError Then
+            If bSuccess Then
                 xmlDocument = New XmlDocument
                 ' With no resolver, external DTDs and entities are not fetched while loading.
                 xmlDocument.XmlResolver = Nothing
@@ -33,37 +32,37 @@ Module XMLHandling
                 Stamm1 = New Stammdaten
                 If Not Stamm1.fill(xmlDocument) Then
                     Form1.Log("Fehler beim Einlesen des XML")
-                    bError = False
+                    bSuccess = False
                 End If
             End If
 
-            If bError Then
+            If bSuccess Then
                 Form1.Log("Validierung START")
 
                 If Not Stamm1.HasResultHeader Then
-                    bError = False
+                    bSuccess = False
                     Form1.Log("Kein ResultHeader in XML vorhanden")
                 End If
 
                 ' Both fields are checked so that each missing one is logged. Clearing
                 ' HasPartnerNat marks the partner as unusable for later code.
-                If bError And Stamm1.HasPartnerNat Then
+                If bSuccess And Stamm1.HasPartnerNat Then
                     If Stamm1._ResultContent._partnerNat._partnerNummer = "" Then
                         Stamm1.HasPartnerNat = False
-                        bError = False
+                        bSuccess = False
                         Form1.Log("Fehler in PartnerNat, keine Partnernummer")
                     End If
                     If Stamm1._ResultContent._partnerNat._betreuerId = "" Then
                         Stamm1.HasPartnerNat = False
-                        bError = False
+                        bSuccess = False
                         Form1.Log("Fehler in PartnerNat, keine BetreuerID")
                     End If
                 End If
 
-                If bError And Stamm1.HasVV Then
+                If bSuccess And Stamm1.HasVV Then
                 End If
 
-                If bError Then
+                If bSuccess Then
                     Form1.Log("Validierung ENDE OK")
                 Else
                     Form1.Log("Validierung ENDE NOK")
@@ -72,17 +71,17 @@ Module XMLHandling
 
         Catch ex As Exception
             Form1.Log("Error Load: " & ex.Message)
-            bError = False
+            bSuccess = False
         End Try
 
-        Return bError
+        Return bSuccess
     End Function
 
     ''' <summary>
     ''' Unlike Load, this runs no schema check. It only fills Stamm1 and requires a result header.
     ''' </summary>
     Public Function Import(ByVal strData As String) As Boolean
-        Dim bError As Boolean = True
+        Dim bSuccess As Boolean = True
         Dim xmlDocument As XmlDocument
 
         Try
@@ -93,24 +92,24 @@ Module XMLHandling
             Stamm1 = New Stammdaten
             If Not Stamm1.fill(xmlDocument) Then
                 Form1.Log("Fehler beim Einlesen des XML")
-                bError = False
+                bSuccess = False
             End If
 
-            If bError Then
+            If bSuccess Then
                 Form1.Log("Starte Validierung")
 
                 If Not Stamm1.HasResultHeader Then
-                    bError = False
+                    bSuccess = False
                     Form1.Log("Kein ResultHeader in XML vorhanden")
                 End If
             End If
 
         Catch ex As Exception
             Form1.Log("Error Import: " & ex.Message)
-            bError = False
+            bSuccess = False
         End Try
 
-        Return bError
+        Return bSuccess
     End Function
 
 #Region "Validation"
