@@ -216,8 +216,7 @@ Public Class Stammdaten
 
         ' Each section is read only if its element exists. The Has* flags record this and are the
         ' only way Transform knows which records hold data.
-        Dim b As Boolean = ExistsNode(ROOTNODE + "/resultHeader")
-        If b = True Then
+        If ExistsNode(ROOTNODE + "/resultHeader") Then
             HasResultHeader = True
             _ResultHeader._mandant = ReadSingleNode(ROOTNODE + "/resultHeader/mandant")
             _ResultHeader._Sprache = ReadSingleNode(ROOTNODE + "/resultHeader/sprache")
@@ -225,20 +224,17 @@ Public Class Stammdaten
 
         End If
 
-        b = ExistsNode(ROOTNODE + "/resultState")
-        If b = True Then
+        If ExistsNode(ROOTNODE + "/resultState") Then
             HasResultState = True
             _ResultState._status = ReadSingleNode(ROOTNODE + "/resultState/state")
             _ResultState._error = ReadSingleNode(ROOTNODE + "/resultState/error")
         End If
 
 
-        b = ExistsNode(ROOTNODE + "/resultContent")
-        If b = True Then
+        If ExistsNode(ROOTNODE + "/resultContent") Then
             HasResultContent = True
 
-            b = ExistsNode(ROOTNODE + "/resultContent/partnerNat")
-            If b = True Then
+            If ExistsNode(ROOTNODE + "/resultContent/partnerNat") Then
                 HasPartnerNat = True
                 _ResultContent._partnerNat._ablaufDatum = ReadSingleNode(ROOTNODE + "/resultContent/partnerNat/ablaufDatum")
                 _ResultContent._partnerNat._auslaenderstatus = ReadSingleNode(ROOTNODE + "/resultContent/partnerNat/auslaenderstatus")
@@ -261,8 +257,7 @@ Public Class Stammdaten
                 _ResultContent._partnerNat._AngestelltenArt = ReadSingleNode(ROOTNODE + "/resultContent/partnerNat/angestelltenArt")
             End If
 
-            b = ExistsNode(ROOTNODE + "/resultContent/partnerJur")
-            If b = True Then
+            If ExistsNode(ROOTNODE + "/resultContent/partnerJur") Then
                 HasPartnerJur = True
                 _ResultContent._partnerJur._ablaufDatum = ReadSingleNode(ROOTNODE + "/resultContent/partnerJur/ablaufDatum")
                 _ResultContent._partnerJur._betreuerId = ReadSingleNode(ROOTNODE + "/resultContent/partnerJur/betreuerId")
@@ -281,8 +276,7 @@ Public Class Stammdaten
                 _ResultContent._partnerJur._versandInstruktion = ReadSingleNode(ROOTNODE + "/resultContent/partnerJur/versandInstruktion")
             End If
 
-            b = ExistsNode(ROOTNODE + "/resultContent/hauptAdresse")
-            If b = True Then
+            If ExistsNode(ROOTNODE + "/resultContent/hauptAdresse") Then
                 HasHauptadresse = True
                 _ResultContent._hauptAdresse._ablaufDatumAdresse = ReadSingleNode(ROOTNODE + "/resultContent/hauptAdresse/ablaufDatumAdresse")
                 _ResultContent._hauptAdresse._banklagernd = ReadSingleNode(ROOTNODE + "/resultContent/hauptAdresse/banklagernd")
@@ -324,8 +318,7 @@ Public Class Stammdaten
                 _ResultContent._hauptAdresse._zeile_7 = ReadSingleNode(ROOTNODE + "/resultContent/hauptAdresse/zeile7")
             End If
 
-            b = ExistsNode(ROOTNODE + "/resultContent/versandAdresse")
-            If b = True Then
+            If ExistsNode(ROOTNODE + "/resultContent/versandAdresse") Then
                 HasVersandadresse = True
                 _ResultContent._versandAdresse._ablaufDatumAdresse = ReadSingleNode(ROOTNODE + "/resultContent/versandAdresse/ablaufDatumAdresse")
                 ' XPath names are case-sensitive, so each path must match the reply's element
@@ -351,8 +344,7 @@ Public Class Stammdaten
                 _ResultContent._versandAdresse._zeile_7 = ReadSingleNode(ROOTNODE + "/resultContent/versandAdresse/zeile_7")
             End If
 
-            b = ExistsNode(ROOTNODE + "/resultContent/mitarbeiter")
-            If b = True Then
+            If ExistsNode(ROOTNODE + "/resultContent/mitarbeiter") Then
                 HasMitarbeiter = True
                 _ResultContent._mitarbeiter._ablaufDatumMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/ablaufDatumMitarbeiter")
                 _ResultContent._mitarbeiter._emailMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/emailMitarbeiter")
@@ -366,8 +358,7 @@ Public Class Stammdaten
                 _ResultContent._mitarbeiter._vornameMitarbeiter = ReadSingleNode(ROOTNODE + "/resultContent/mitarbeiter/vornameMitarbeiter")
             End If
 
-            b = ExistsNode(ROOTNODE + "/resultContent/vv")
-            If b = True Then
+            If ExistsNode(ROOTNODE + "/resultContent/vv") Then
                 HasVV = True
                 _ResultContent._vv._ablaufDatum = ReadSingleNode(ROOTNODE + "/resultContent/vv/ablaufDatum")
                 _ResultContent._vv._ausnahmeVI = ReadSingleNode(ROOTNODE + "/resultContent/vv/ausnahmeVI")
